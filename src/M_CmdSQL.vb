@@ -278,7 +278,7 @@ Module M_CmdSQL
 				If TypSpecifIni.Compression = "OUI" Then
 					Call S_EnCoursMenu("", -99, 0)
 					Call S_EnCoursMenu("Décompression sauvegarde", -99, 0)
-					FichierZip = EmplacementSauvegarde & "\Sauve_" & NomBasePhysique & SuffixeNomFichier & ".ZIP"
+					FichierZip = EmplacementSauvegarde & "\Sauve_" & NomBasePhysique & SuffixeNomFichier & ".zip"
 					FichierSauvegarde = EmplacementSauvegarde & "\Sauve_" & NomBasePhysique & SuffixeNomFichier & ".BAK"
 					ReturnCode = F_DecompressionFichier(FichierZip, EmplacementSauvegarde, FichierExtrait)
 					If ReturnCode <> "OK" Then Return ReturnCode
@@ -296,7 +296,7 @@ Module M_CmdSQL
 				If TypSpecifIni.Compression = "OUI" Then
 					Call S_EnCoursMenu("", -99, 0)
 					Call S_EnCoursMenu("Décompression sauvegarde", -99, 0)
-					FichierZip = EmplacementSauvegarde & "\Sauve_" & NomBasePhysique & ".ZIP"
+					FichierZip = EmplacementSauvegarde & "\Sauve_" & NomBasePhysique & ".zip"
 					FichierSauvegarde = EmplacementSauvegarde & "\Sauve_" & NomBasePhysique & ".BAK"
 					ReturnCode = F_DecompressionFichier(FichierZip, EmplacementSauvegarde, FichierExtrait)
 					If ReturnCode <> "OK" Then Return ReturnCode

@@ -108,16 +108,14 @@ Module M_Main
 
             End Select
 
-            ' The type is mapped only when no period is given: DIF becomes Differentielle with
-            ' NOINIT, and anything else Complete with INIT.
-            If PeriodeTemp = "" Then
-                If TypeSauvegarde = "DIF" Then
-                    TypeSauvegarde = "Differentielle"
-                    PeriodeTemp = "NOINIT"
-                Else
-                    TypeSauvegarde = "Complete"
-                    PeriodeTemp = "INIT"
-                End If
+            ' DIF becomes Differentielle and anything else Complete, whatever the field count. A
+            ' missing period defaults to NOINIT for DIF and INIT otherwise.
+            If TypeSauvegarde = "DIF" Then
+                TypeSauvegarde = "Differentielle"
+                If PeriodeTemp = "" Then PeriodeTemp = "NOINIT"
+            Else
+                TypeSauvegarde = "Complete"
+                If PeriodeTemp = "" Then PeriodeTemp = "INIT"
             End If
 
             ' Example: a suffix of Paire becomes _Paire.
