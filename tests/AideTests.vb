@@ -85,6 +85,14 @@ Friend Module AideTests
         Return SauveBaseSQL.My.MyProject.Forms.FrmMenu
     End Function
 
+    ''' <summary>
+    ''' Un clic sur un bouton d'une feuille que les tests n'affichent pas (l'afficher lancerait
+    ''' S_Main avec les arguments du lanceur de tests) : l'évènement Click du bouton.
+    ''' </summary>
+    Public Sub S_Clic(ByVal Bouton As Button)
+        GetType(Button).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Bouton, {EventArgs.Empty})
+    End Sub
+
     ''' <summary>Le fichier INI du programme, à côté de l'exe chargé par les tests.</summary>
     Public Function F_FichierIni() As String
         Return F_EmplacementNomCompletFichier("Ini")
