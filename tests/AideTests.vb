@@ -55,6 +55,7 @@ Friend Module AideTests
         For Each Travail As Action In Travaux.GetConsumingEnumerable()
             Travail()
             Application.DoEvents()
+            FeuillesTraitees.Clear()
         Next
     End Sub
 
@@ -73,7 +74,14 @@ Friend Module AideTests
                 Boutons.First(Function(b) b.Text = "OK").PerformClick()
             ElseIf ActionFeuille IsNot Nothing Then
                 Dim Action As Action(Of Form) = ActionFeuille
-                Feuille.BeginInvoke(Sub() Action(Feuille))
+                Feuille.BeginInvoke(Sub()
+                                        Try
+                                            Action(Feuille)
+                                        Catch ex As Exception
+                                            BoitesVues.Add("Erreur du test : " & ex.ToString())
+                                            Feuille.Close()
+                                        End Try
+                                    End Sub)
             Else
                 FeuillesTraitees.Remove(Feuille)
             End If
