@@ -140,7 +140,7 @@ Public Module Moteur
     Private Function F_Condition(ByVal Session As SessionSql, ByVal Instruction As List(Of Jeton), ByVal Parametres As Dictionary(Of String, Object)) As Boolean
         Dim Negation As Boolean = Instruction.Count > 1 AndAlso Instruction(1).Majuscule = "NOT"
         Dim Debut As Integer = If(Negation, 2, 1)
-        If Instruction.Count < Debut + 4 OrElse Instruction(Debut).Majuscule <> "EXISTS" OrElse Instruction(Debut + 1).Texte <> "(" Then F_ErreurSyntaxe(Instruction, Debut)
+        If Instruction.Count < Debut + 4 OrElse Instruction(Debut).Majuscule <> "EXISTS" OrElse Instruction(Debut + 1).Texte <> "(" Then S_ErreurSyntaxe(Instruction, Debut)
         Dim Requete As List(Of Jeton) = Instruction.GetRange(Debut + 2, Instruction.Count - Debut - 3)
         Dim Noms As New List(Of String)
         Dim Lignes As New List(Of Object())
@@ -148,7 +148,7 @@ Public Module Moteur
         Return (Lignes.Count > 0) Xor Negation
     End Function
 
-    Private Sub F_ErreurSyntaxe(ByVal Instruction As List(Of Jeton), ByVal Position As Integer)
+    Private Sub S_ErreurSyntaxe(ByVal Instruction As List(Of Jeton), ByVal Position As Integer)
         Dim Pres As String = If(Position < Instruction.Count, Instruction(Position).Texte, Instruction(Instruction.Count - 1).Texte)
         Throw New ErreurSql(102, "Incorrect syntax near '" & Pres & "'.")
     End Sub
@@ -157,7 +157,7 @@ Public Module Moteur
         Dim Mot1 As String = If(I.Count > 1, I(1).Majuscule, "")
         Select Case I(0).Majuscule
             Case "USE"
-                If I.Count <> 2 Then F_ErreurSyntaxe(I, 2)
+                If I.Count <> 2 Then S_ErreurSyntaxe(I, 2)
                 Dim Base As BaseSql = F_BaseExistante(I(1).Nom)
                 Dim Ancienne As String = Session.Base
                 Session.Base = Base.Nom
@@ -165,7 +165,7 @@ Public Module Moteur
                 Rep.S_FinInstruction(False, 0)
             Case "CREATE", "DROP"
                 If Mot1 = "DATABASE" Then
-                    If I.Count <> 3 Then F_ErreurSyntaxe(I, 3)
+                    If I.Count <> 3 Then S_ErreurSyntaxe(I, 3)
                     If I(0).Majuscule = "CREATE" Then
                         If F_Base(I(2).Nom) IsNot Nothing Then Throw New ErreurSql(1801, "Database '" & I(2).Nom & "' already exists. Choose a different database name.")
                         S_CreationBase(I(2).Nom)
@@ -191,7 +191,7 @@ Public Module Moteur
                     S_EcritureCatalogue()
                     Rep.S_FinInstruction(False, 0)
                 Else
-                    F_ErreurSyntaxe(I, 1)
+                    S_ErreurSyntaxe(I, 1)
                 End If
             Case "BACKUP"
                 S_Sauvegarde(I)
@@ -212,7 +212,7 @@ Public Module Moteur
             Case "SELECT", "INSERT", "UPDATE", "DELETE"
                 S_InstructionSqlite(Session, I, Parametres, Rep)
             Case Else
-                F_ErreurSyntaxe(I, 0)
+                S_ErreurSyntaxe(I, 0)
         End Select
     End Sub
 #End Region
@@ -247,7 +247,7 @@ Public Module Moteur
         Dim p As Integer = Debut
         While p < I.Count
             Dim Nom As String = I(p).Majuscule
-            If Nom = "" Then F_ErreurSyntaxe(I, p)
+            If Nom = "" Then S_ErreurSyntaxe(I, p)
             If Nom = "MOVE" AndAlso p + 3 < I.Count AndAlso I(p + 2).Majuscule = "TO" Then
                 Options.Add((Nom, I(p + 1).Valeur, I(p + 3).Valeur))
                 p += 4
@@ -259,7 +259,7 @@ Public Module Moteur
                 p += 1
             End If
             If p < I.Count Then
-                If I(p).Texte <> "," Then F_ErreurSyntaxe(I, p)
+                If I(p).Texte <> "," Then S_ErreurSyntaxe(I, p)
                 p += 1
             End If
         End While
@@ -268,8 +268,8 @@ Public Module Moteur
 
     ''' <summary>BACKUP DATABASE|LOG base TO DISK = 'fichier' WITH INIT|NOINIT[, DIFFERENTIAL], NAME = N'...'</summary>
     Private Sub S_Sauvegarde(ByVal I As List(Of Jeton))
-        If I.Count < 7 OrElse (I(1).Majuscule <> "DATABASE" AndAlso I(1).Majuscule <> "LOG") OrElse I(3).Majuscule <> "TO" OrElse I(4).Majuscule <> "DISK" OrElse I(5).Texte <> "=" OrElse I(6).Genre <> GenreJeton.Chaine Then F_ErreurSyntaxe(I, 1)
-        If I.Count > 7 AndAlso I(7).Majuscule <> "WITH" Then F_ErreurSyntaxe(I, 7)
+        If I.Count < 7 OrElse (I(1).Majuscule <> "DATABASE" AndAlso I(1).Majuscule <> "LOG") OrElse I(3).Majuscule <> "TO" OrElse I(4).Majuscule <> "DISK" OrElse I(5).Texte <> "=" OrElse I(6).Genre <> GenreJeton.Chaine Then S_ErreurSyntaxe(I, 1)
+        If I.Count > 7 AndAlso I(7).Majuscule <> "WITH" Then S_ErreurSyntaxe(I, 7)
         Dim Journal As Boolean = I(1).Majuscule = "LOG"
         Dim Terminaison As String = If(Journal, "BACKUP LOG", "BACKUP DATABASE")
         Dim Base As BaseSql = F_BaseExistante(I(2).Nom)
@@ -312,8 +312,8 @@ Public Module Moteur
             Rep.S_FinInstruction(True, Lignes.Count)
             Return
         End If
-        If I.Count < 7 OrElse I(1).Majuscule <> "DATABASE" OrElse I(3).Majuscule <> "FROM" OrElse I(4).Majuscule <> "DISK" OrElse I(5).Texte <> "=" OrElse I(6).Genre <> GenreJeton.Chaine Then F_ErreurSyntaxe(I, 1)
-        If I.Count > 7 AndAlso I(7).Majuscule <> "WITH" Then F_ErreurSyntaxe(I, 7)
+        If I.Count < 7 OrElse I(1).Majuscule <> "DATABASE" OrElse I(3).Majuscule <> "FROM" OrElse I(4).Majuscule <> "DISK" OrElse I(5).Texte <> "=" OrElse I(6).Genre <> GenreJeton.Chaine Then S_ErreurSyntaxe(I, 1)
+        If I.Count > 7 AndAlso I(7).Majuscule <> "WITH" Then S_ErreurSyntaxe(I, 7)
         Const Terminaison As String = "RESTORE DATABASE"
         Dim NomBase As String = I(2).Nom
         Dim Options = F_Options(I, 8)
