@@ -443,18 +443,7 @@ Module M_CommunFichiersBAT
         '' preparer la liste
         FrmChoixBasesPlanif.ChkListeBase.Items.Clear()
         Try
-            Query = ""
-            Query &= "SELECT DB_NAME(dbid) AS NomBase "
-            ' MASTER..SYSDATABASES lists every database on the server, one row per dbid.
-            Query &= "FROM MASTER..SYSDATABASES "
-            Query &= "WHERE DB_NAME(dbid) <> 'master'"
-            Query &= "AND DB_NAME(dbid) <> 'tempdb' "
-            Query &= "AND DB_NAME(dbid) <> 'model' "
-            Query &= "AND DB_NAME(dbid) <> 'msdb' "
-            Query &= "AND DB_NAME(dbid) <> 'pubs' "
-            Query &= "AND DB_NAME(dbid) <> 'Northwind' "
-            Query &= "AND DB_NAME(dbid) <> 'C_MODEL' "
-            Query &= "ORDER BY DB_NAME(dbid) "
+            Query = F_RequeteListeBases()
             MySQLcmd = M_SQL.F_InitConnexionOdbc(ConnexSQL, Query)
 
             '' ajouter les listes
@@ -474,6 +463,26 @@ Module M_CommunFichiersBAT
             M04_GestionErreurs.F_InterceptionErreurs(ex, "", "")
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Every database except the system and sample databases, sorted by name. Also used for the
+    ''' drop-down list of bases (M_Traitements).
+    ''' </summary>
+    Public Function F_RequeteListeBases() As String
+        Dim Query As String = ""
+        Query &= "SELECT DB_NAME(dbid) AS NomBase "
+        ' MASTER..SYSDATABASES lists every database on the server, one row per dbid.
+        Query &= "FROM MASTER..SYSDATABASES "
+        Query &= "WHERE DB_NAME(dbid) <> 'master'"
+        Query &= "AND DB_NAME(dbid) <> 'tempdb' "
+        Query &= "AND DB_NAME(dbid) <> 'model' "
+        Query &= "AND DB_NAME(dbid) <> 'msdb' "
+        Query &= "AND DB_NAME(dbid) <> 'pubs' "
+        Query &= "AND DB_NAME(dbid) <> 'Northwind' "
+        Query &= "AND DB_NAME(dbid) <> 'C_MODEL' "
+        Query &= "ORDER BY DB_NAME(dbid) "
+        Return Query
+    End Function
 
     ''' <summary>
     ''' The checked items are copied into TabListeBase in display order. The counter starts at -1,

@@ -56,17 +56,7 @@ Module M_Traitements
             End If
             Dim TexteSaisi As String = Liste.Text
 
-            Query = ""
-            Query &= "SELECT DB_NAME(dbid) AS NomBase "
-            Query &= "FROM MASTER..SYSDATABASES "
-            Query &= "WHERE DB_NAME(dbid) <> 'master' "
-            Query &= "AND DB_NAME(dbid) <> 'tempdb' "
-            Query &= "AND DB_NAME(dbid) <> 'model' "
-            Query &= "AND DB_NAME(dbid) <> 'msdb' "
-            Query &= "AND DB_NAME(dbid) <> 'pubs' "
-            Query &= "AND DB_NAME(dbid) <> 'Northwind' "
-            Query &= "AND DB_NAME(dbid) <> 'C_MODEL' "
-            Query &= "ORDER BY DB_NAME(dbid) "
+            Query = F_RequeteListeBases()
 
             Liste.Items.Clear()
             If Origine = "ListeUtilisateur" Then Liste.Items.Add("_TOUTES_")
