@@ -231,11 +231,12 @@ Module M04_GestionErreurs
         '-------------------------------------------------------------------------------------------------------------
         ' Mail Erreur avec Try Mail
         '-------------------------------------------------------------------------------------------------------------
+        ' Declared before the Try, so that the catch block too can let go of the attached log.
+        Dim MyNewMailMsg As Net.Mail.MailMessage = New Net.Mail.MailMessage()
         Try
 
             ' Sends one plain-text mail. Any failure in building or sending it ends in the catch
             ' block below.
-            Dim MyNewMailMsg As Net.Mail.MailMessage = New Net.Mail.MailMessage()
 
             ' 08/11/2014 plusieurs mailsEmetteur possibles, j'ai mis en ligne le 1er en émetteur
             Dim TabMailEmetteur() As String  ' mail (ou LibelléMail)
@@ -341,8 +342,12 @@ Module M04_GestionErreurs
             End If
 
             MySMTP.Send(MyNewMailMsg)
+            ' The attachment holds the log open until it is disposed, and the log is written again
+            ' at the next error.
+            MyNewMailMsg.Attachments.Dispose()
 
         Catch ex As Exception
+            MyNewMailMsg.Attachments.Dispose()
             ' The failed mail is counted as its own incident, on top of the one counted by the
             ' caller.
             NbIncidentsTraitements += 1
