@@ -94,11 +94,16 @@ Friend Module AideTests
     End Function
 
     ''' <summary>
-    ''' Un clic sur un bouton d'une feuille que les tests n'affichent pas (l'afficher lancerait
-    ''' S_Main avec les arguments du lanceur de tests) : l'évènement Click du bouton.
+    ''' Un évènement d'un contrôle d'une feuille que les tests n'affichent pas (l'afficher lancerait
+    ''' S_Main avec les arguments du lanceur de tests), levé par sa méthode On... (OnKeyDown...).
     ''' </summary>
+    Public Sub S_Evenement(ByVal Controle As Control, ByVal NomMethode As String, ByVal Args As EventArgs)
+        GetType(Control).GetMethod(NomMethode, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Controle, {Args})
+    End Sub
+
+    ''' <summary>Un clic sur un bouton : son évènement Click.</summary>
     Public Sub S_Clic(ByVal Bouton As Button)
-        GetType(Button).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Bouton, {EventArgs.Empty})
+        S_Evenement(Bouton, "OnClick", EventArgs.Empty)
     End Sub
 
     ''' <summary>Le fichier INI du programme, à côté de l'exe chargé par les tests.</summary>

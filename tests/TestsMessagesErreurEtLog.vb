@@ -1,6 +1,5 @@
 Imports System.Net
 Imports System.Net.Sockets
-Imports System.Reflection
 Imports System.Text
 Imports System.Threading.Tasks
 
@@ -80,18 +79,13 @@ Public Class TestsMessagesErreurEtLog
         Assert.StartsWith("Message : ", BoitesVues(1))
     End Sub
 
-    ''' <summary>Un évènement de Menu, levé comme Windows le lève sur la feuille.</summary>
-    Private Shared Sub S_Evenement(ByVal NomMethode As String, ByVal Args As EventArgs)
-        GetType(Control).GetMethod(NomMethode, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Menu, {Args})
-    End Sub
-
     Private Shared Sub S_DoubleClic(ByVal ParamArray Touches As Keys())
         For Each Touche As Keys In Touches
-            S_Evenement("OnKeyDown", New KeyEventArgs(Touche))
+            S_Evenement(Menu, "OnKeyDown", New KeyEventArgs(Touche))
         Next
-        S_Evenement("OnMouseDoubleClick", New MouseEventArgs(MouseButtons.Left, 2, 20, 20, 0))
+        S_Evenement(Menu, "OnMouseDoubleClick", New MouseEventArgs(MouseButtons.Left, 2, 20, 20, 0))
         For Each Touche As Keys In Touches
-            S_Evenement("OnKeyUp", New KeyEventArgs(Touche))
+            S_Evenement(Menu, "OnKeyUp", New KeyEventArgs(Touche))
         Next
     End Sub
 
