@@ -50,10 +50,10 @@ Public Class FrmMenu
 #Region "Selection emplacement sauvegarde"
     Private Sub BtEmplacementSauvegarde_Click(sender As System.Object, e As System.EventArgs) Handles BtEmplacementSauvegarde.Click
         Try
-            BoiteSelectionEmplacement.ShowDialog()
+            If BoiteSelectionEmplacement.ShowDialog() <> DialogResult.OK Then Exit Sub
             Me.Cursor = Cursors.WaitCursor
-            ' SelectedPath overwrites both the memory structure and the text box, so the choice
-            ' takes effect at once without a save.
+            ' A chosen SelectedPath overwrites both the memory structure and the text box, so the
+            ' choice takes effect at once without a save. A cancelled dialog changes nothing.
             TypMemoIni.EmplacementSauvegarde = BoiteSelectionEmplacement.SelectedPath
             TxtEmplacementSauvegarde.Text = TypMemoIni.EmplacementSauvegarde
             Me.Cursor = Cursors.Default
@@ -66,7 +66,7 @@ Public Class FrmMenu
 #Region "Selection emplacement données"
     Private Sub BtEmplacementDonnees_Click(sender As System.Object, e As System.EventArgs) Handles BtEmplacementDonnees.Click
         Try
-            BoiteSelectionEmplacement.ShowDialog()
+            If BoiteSelectionEmplacement.ShowDialog() <> DialogResult.OK Then Exit Sub
             Me.Cursor = Cursors.WaitCursor
             TypMemoIni.EmplacementDonnees = BoiteSelectionEmplacement.SelectedPath
             TxtEmplacementDonnees.Text = TypMemoIni.EmplacementDonnees
@@ -159,6 +159,7 @@ Public Class FrmMenu
             Me.Cursor = Cursors.Default
 
         Catch ex As Exception
+            Me.Cursor = Cursors.Default
             F_InterceptionErreurs(ex, "", "")
         End Try
     End Sub

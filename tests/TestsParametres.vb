@@ -39,4 +39,31 @@ Public Class TestsParametres
         Assert.Equal(16384, TypParam.LimiteAffichage)
     End Sub
 
+    ''' <summary>Un clic sur le bouton, la boîte de dossiers fermée par Resultat ; rend les deux emplacements affichés et mémorisés.</summary>
+    Private Shared Function F_ChoixEmplacement(ByVal Bouton As Func(Of Button), ByVal Resultat As DialogResult) As String()
+        Dim Textes As String() = Nothing
+        ' Une ouverture par appel : la boîte resservie n'est répondue qu'une fois par travail.
+        S_SurFilUI(Sub()
+                       ActionFeuille = Sub(Feuille) Feuille.DialogResult = Resultat
+                       S_Clic(Bouton())
+                       ActionFeuille = Nothing
+                       Textes = {Menu.TxtEmplacementDonnees.Text, TypMemoIni.EmplacementDonnees, Menu.TxtEmplacementSauvegarde.Text, TypMemoIni.EmplacementSauvegarde}
+                   End Sub)
+        Return Textes
+    End Function
+
+    <Fact>
+    Public Sub EmplacementsDonneesEtSauvegarde_DossierChoisi_DialogueAnnuleGardeLeDossier()
+        S_SurFilUI(Sub()
+                       Menu.TxtEmplacementSauvegarde.Text = "/srv/sauvegardes"
+                       TypMemoIni.EmplacementSauvegarde = "/srv/sauvegardes"
+                       Menu.BoiteSelectionEmplacement.SelectedPath = "/srv/choisi"
+                   End Sub)
+
+        Assert.Equal({"/srv/choisi", "/srv/choisi", "/srv/sauvegardes", "/srv/sauvegardes"}, F_ChoixEmplacement(Function() Menu.BtEmplacementDonnees, DialogResult.OK))
+        Assert.Equal({"/srv/choisi", "/srv/choisi", "/srv/sauvegardes", "/srv/sauvegardes"}, F_ChoixEmplacement(Function() Menu.BtEmplacementSauvegarde, DialogResult.Cancel))
+        S_SurFilUI(Sub() Menu.BoiteSelectionEmplacement.SelectedPath = "/srv/autre")
+        Assert.Equal({"/srv/choisi", "/srv/choisi", "/srv/sauvegardes", "/srv/sauvegardes"}, F_ChoixEmplacement(Function() Menu.BtEmplacementDonnees, DialogResult.Cancel))
+    End Sub
+
 End Class
