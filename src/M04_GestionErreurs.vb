@@ -181,7 +181,7 @@ Module M04_GestionErreurs
                 MsgLigneSep = "-----------------------------------------------------------------------------"
                 MsgAffich = Now & "   #   " & MsgConfirmErreur & vbCrLf & vbCrLf & MsgLigneSep & vbCrLf & vbCrLf & MsgFichLog
 
-                Reponse = F_EcritureFichier(MsgAffich, NomCompletFichierLog)
+                Reponse = F_PreparationEcritureFichier(MsgAffich, NomCompletFichierLog)
 
             End If
 

@@ -593,7 +593,7 @@ Module M_Fichier
         Try
             Dim Ok As Boolean
 
-            IndiceLigne = 1
+            IndiceLigne = 0
 
             ' A missing file returns "", the same as a read error, so callers cannot tell the two
             ' apart.
@@ -605,11 +605,11 @@ Module M_Fichier
                 Dim MaLigne As String
                 MaLigne = ""
                 Do
-                    ' With -1, the default, the whole file is read. Any other value can end the
-                    ' loop early through IndiceLigne.
+                    ' With -1, the default, the whole file is read. Any other value stops the
+                    ' loop once Nblignes lines have been read.
                     If Not Nblignes = -1 Then
                         IndiceLigne = IndiceLigne + 1
-                        If IndiceLigne = Nblignes Then Exit Do
+                        If IndiceLigne > Nblignes Then Exit Do
                     End If
                     MaLigne = FichTemplate.ReadLine
                     Lecture = Lecture & MaLigne & vbCrLf

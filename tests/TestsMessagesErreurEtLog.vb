@@ -79,6 +79,20 @@ Public Class TestsMessagesErreurEtLog
         Assert.StartsWith("Message : ", BoitesVues(1))
     End Sub
 
+    <Fact>
+    Public Sub LogLimite_GardeLesPremieresLignesDeLAncienLogSousLaNouvelle()
+        File.WriteAllLines(F_FichierIni(), {"[GestionConfirmErreur]", "CreationFichier=OUI", "EnvoiMail=NON", "LimiteLigneLog=5"})
+        Dim Log As String = F_EmplacementNomCompletFichier("Log")
+        Dim Ancien As String() = Enumerable.Range(1, 10).Select(Function(n) "ancienne ligne " & n & " " & New String("x"c, 100)).ToArray()
+        File.WriteAllLines(Log, Ancien)
+
+        S_SurFilUI(Sub() S_GestionConfirmErreur("Erreur à limiter."))
+
+        Dim Lignes As String() = File.ReadAllLines(Log)
+        Assert.EndsWith("   #   Erreur à limiter.", Lignes(0))
+        Assert.Equal(Ancien.Take(5).ToArray(), Lignes.Skip(4).ToArray())
+    End Sub
+
     Private Shared Sub S_DoubleClic(ByVal ParamArray Touches As Keys())
         For Each Touche As Keys In Touches
             S_Evenement(Menu, "OnKeyDown", New KeyEventArgs(Touche))
