@@ -78,7 +78,7 @@ Module M03_Divers
 
             'Suppression des traitements antérieurs
             If TypParam.InstanceMultiple = "NON" Then
-                RetourFct = F_SuppressionProcessPrecedent(IdProcess, HistoriqueTraitementsSQL)
+                RetourFct = F_SuppressionProcessPrecedent(GetCurrentProcess.Id, HistoriqueTraitementsSQL)
                 If RetourFct <> "OK" Then
                     Return RetourFct
                 End If

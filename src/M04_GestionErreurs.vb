@@ -343,8 +343,10 @@ Module M04_GestionErreurs
 
             MySMTP.Send(MyNewMailMsg)
             ' The attachment holds the log open until it is disposed, and the log is written again
-            ' at the next error.
+            ' at the next error. Disposing the client ends its SMTP connection.
             MyNewMailMsg.Attachments.Dispose()
+            MyNewMailMsg.Dispose()
+            MySMTP.Dispose()
 
         Catch ex As Exception
             MyNewMailMsg.Attachments.Dispose()

@@ -169,7 +169,7 @@ Module M07_TraiteChaine
 
                         Resultat = "'" + Resultat + "'"
 
-                    Case "Double"
+                    Case "Double", "Decimal"
 
                         Resultat = Donnee.ToString
                         ' Si le paramétre pointé
@@ -254,7 +254,7 @@ Module M07_TraiteChaine
 
                         Resultat = "'" + Resultat + "'"
 
-                    Case "Double"
+                    Case "Double", "Decimal"
 
                         Resultat = Donnee.ToString
 
@@ -339,7 +339,7 @@ Module M07_TraiteChaine
 
                         Resultat = "'" + Resultat + "'"
 
-                    Case "Double"
+                    Case "Double", "Decimal"
 
                         Resultat = Donnee.ToString
                         ' Si le paramétre pointé
@@ -516,7 +516,7 @@ Module M07_TraiteChaine
 
                     Else
 
-                        PX_retour = Donnee
+                        PX_retour = Trim(Donnee)
 
                     End If
 
@@ -752,6 +752,7 @@ Module M07_TraiteChaine
 
         FF_chaine = Replace(FF_chaine, "À", "A")
         FF_chaine = Replace(FF_chaine, "Á", "A")
+        FF_chaine = Replace(FF_chaine, "Â", "A")
         FF_chaine = Replace(FF_chaine, "Ã", "A")
         FF_chaine = Replace(FF_chaine, "Ä", "A")
         FF_chaine = Replace(FF_chaine, "Å", "A")
@@ -769,6 +770,7 @@ Module M07_TraiteChaine
         FF_chaine = Replace(FF_chaine, "È", "E")
         FF_chaine = Replace(FF_chaine, "É", "E")
         FF_chaine = Replace(FF_chaine, "Ê", "E")
+        FF_chaine = Replace(FF_chaine, "Ë", "E")
         FF_chaine = Replace(FF_chaine, "Ē", "E")
         FF_chaine = Replace(FF_chaine, "Ĕ", "E")
         FF_chaine = Replace(FF_chaine, "Ė", "E")
@@ -801,7 +803,7 @@ Module M07_TraiteChaine
         FF_chaine = Replace(FF_chaine, "Ņ", "N")
         FF_chaine = Replace(FF_chaine, "Ň", "N")
         FF_chaine = Replace(FF_chaine, "Ó", "O")
-        FF_chaine = Replace(FF_chaine, "Ô", "O")
+        FF_chaine = Replace(FF_chaine, "Ò", "O")
         FF_chaine = Replace(FF_chaine, "Ô", "O")
         FF_chaine = Replace(FF_chaine, "Õ", "O")
         FF_chaine = Replace(FF_chaine, "Ö", "O")

@@ -408,6 +408,9 @@ Module M_CommunFichiersBAT
             NomFichierEtExt = StrFichierRacine + ".bat"
             NomFichierBat = NomDossierComplet + "\" + NomFichierEtExt
             If PlanificationDemande = 6 Then ResultStr = M_Planifications.F_MemoTraitementPlanif(StrFichierRacine, NomFichierBat, "Matin", "", SuffixeNomFichier, "")
+            If Not ResultStr = "OK" Then
+                Return ResultStr
+            End If
             'Détermine le texte du fichier BAT en fonction du Traitement demandé en Indépendant ou en Lié
             If M02_Declarations.TraitementEnCours = "BAT_Independant" Then
                 ResultStr = M_Fichiers_BAT_Independant.F_ContenuFichierSauveSQLMasterIndependant(NomDossierCourt, DirBackup, SuffixeNomFichier, TexteBat)
