@@ -402,6 +402,7 @@ Module M_Fichier
 
             Exit Function
         Catch ex As Exception
+            FichTemplate.Close()
             F_InterceptionErreurs(ex, "", "")
             F_LectureFichierBinaire = ""
             Exit Function
@@ -442,6 +443,7 @@ Module M_Fichier
 
             Exit Function
         Catch ex As Exception
+            FichTemplate.Close()
             F_InterceptionErreurs(ex, "", "")
             F_LectureFichier = ""
             Exit Function
@@ -479,6 +481,7 @@ Module M_Fichier
 
             Exit Function
         Catch ex As Exception
+            FichTemplate.Close()
             F_InterceptionErreurs(ex, "", "")
             F_LectureFichierUTF7 = ""
             Exit Function
@@ -514,6 +517,7 @@ Module M_Fichier
 
             Exit Function
         Catch ex As Exception
+            FichTemplate.Close()
             F_InterceptionErreurs(ex, "", "")
             F_LectureFichierAnsiDefaut = ""
             Exit Function
@@ -547,6 +551,7 @@ Module M_Fichier
 
             Exit Function
         Catch ex As Exception
+            FichTemplate.Close()
             F_InterceptionErreurs(ex, "", "")
             F_LectureFichierUnicode = ""
             Exit Function
@@ -557,7 +562,7 @@ Module M_Fichier
         Dim FichImport As IO.FileStream
         Dim FichTemplate As IO.StreamReader
         FichImport = New FileStream(NomFichier, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
-        FichTemplate = New StreamReader(FichImport, System.Text.Encoding.UTF8)
+        FichTemplate = New StreamReader(FichImport, System.Text.Encoding.UTF32)
 
         Dim Lecture As String
 
@@ -577,6 +582,7 @@ Module M_Fichier
 
             Exit Function
         Catch ex As Exception
+            FichTemplate.Close()
             F_InterceptionErreurs(ex, "", "")
             F_LectureFichierUTF32 = ""
             Exit Function
@@ -622,6 +628,7 @@ Module M_Fichier
             End If
             Exit Function
         Catch ex As Exception
+            If Not FichImport Is Nothing Then FichImport.Close()
             F_InterceptionErreurs(ex, "", "")
             F_LectureFichierAvecTest = ""
             Exit Function
@@ -823,6 +830,7 @@ Module M_Fichier
 
             Exit Function
         Catch ex As Exception
+            lStreamWriter.Close()
             F_EcritureFichier = F_InterceptionErreurs(ex, "", "")
             Exit Function
         End Try

@@ -62,7 +62,7 @@ Module M_Fichier_Import
     ''' </summary>
     ''' <param name="NomFichierTrouve">Nom du fichier à download (récupéré du FTP et / ou décompressé)</param>
     ''' <param name="ExtensionFichier">Extension à traiter : CSV ou ZIP</param>
-    ''' <returns>String - Statuts de retour de traitement</returns>
+    ''' <returns>String - Contenu du fichier lu, vide en cas d'erreur</returns>
     ''' <remarks>Jira LWA_774 - 02/10/2013</remarks>
     ''' <remarks>Jira LWA_1037 - 27/05/2015 - Lecture des fichiers FTP en UTF7 </remarks>
     Public Function F_DownloadLectureContenuFichier(ByRef NomFichierTrouve As String, ByVal ExtensionFichier As String, Optional ByVal TypeCodage As String = "UTF8") As String
@@ -101,7 +101,7 @@ Module M_Fichier_Import
                 Else
                     'Décompression dans le répertoire local 
                     RetourFonction = F_DecompressionFichier(.NomCompletFichier, .CheminFichierLocal, NomFichierFTP)
-                    If RetourFonction <> "OK" Then Return RetourFonction
+                    If RetourFonction <> "OK" Then Return ""
                     'Suppression du fichier téléchargé sur le dossier local 
                     My.Computer.FileSystem.DeleteFile(.NomCompletFichier)
                     'Definition du fichier en-tête décompressé localement 
@@ -268,7 +268,7 @@ Module M_Fichier_Import
             TypFtp = F_ChoixFTP_A_Utiliser(TypFichImport.Site, TypFichImport.Login, TypFichImport.Pwd, TypFichImport.NbEssaiMax)
 
             'Suppression du fichier FTP avec essai 
-            F_EffaceFichierFTPAvecEssai(NomFichier, TypFtp.Site, TypFtp.Login, TypFtp.Pwd, TypFichImport.NbEssaiMax, MemoPlanifier)
+            F_EffaceFichierFTPAvecEssai(NomFichier, TypFtp.Site, TypFtp.Login, TypFtp.Pwd, TypFtp.NbEssaiMax, MemoPlanifier)
 
         Catch ex As Exception
             'Interception de l'erreur et écriture dans log 

@@ -134,7 +134,7 @@ Module M_Ftp
 
         If UriFichier.Scheme <> Uri.UriSchemeFtp Then
             System.Windows.Forms.MessageBox.Show("Le chemin du fichier sur le serveur FTP n'est pas valide", "Une erreur est survenue", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-            Return False
+            Return True
         End If
 
         If FichierLocal.Scheme <> Uri.UriSchemeFile Then
@@ -276,6 +276,9 @@ Module M_Ftp
                 sr.Close()
             Else
                 If Not ftpStream Is Nothing And Not ProblemeFTP Then ftpStream.Close()
+                ' After a failed transfer, Abort releases the response stream and its connection
+                ' (after a success it does nothing more).
+                If Not ftpStream Is Nothing Then clientFtp.Abort()
                 ' fileStream is closed on every path, writing out the bytes received so far. If
                 ' the transfer failed midway, the partial file stays on disk.
                 If Not fileStream Is Nothing Then fileStream.Close()
@@ -460,14 +463,15 @@ Module M_Ftp
             ' Contrairement à ce que l'on fait habituellement, aucun proxy n'est utilisé
             clientFtp.Proxy = Nothing
 
-            ' On récupère le flux de données du serveur...
-            ftpStream = clientFtp.GetRequestStream
-
             ' File.Open with only a mode asks for read/write access. A missing source raises
             ' FileNotFoundException, a locked one IOException, and both are caught and retried. A
             ' read-only source raises UnauthorizedAccessException, which reaches the wrapper's
-            ' general handler.
+            ' general handler. It is opened before the request stream, so a failed open sends
+            ' no file to the server.
             fileStream = File.Open(CheminSourceLocal, FileMode.Open)
+
+            ' On récupère le flux de données du serveur...
+            ftpStream = clientFtp.GetRequestStream
 
             ' On utilise un buffer afin d'alléger le processus de copie
             Dim buffer(1024) As Byte ' 1kb
@@ -579,7 +583,7 @@ Module M_Ftp
             End If
 
             For CptEssai = 1 To TypFtp.NbEssaiMax - 1
-                ProblemeFTP = F_EffaceFichierFTP(NomFichierSurFtp, TypFtp.Login, TypFtp.Pwd, CptEssai + 1, TypFtp.NbEssaiMax, True)
+                ProblemeFTP = F_EffaceFichierFTP(NomFichierSurFtp, TypFtp.Login, TypFtp.Pwd, CptEssai, TypFtp.NbEssaiMax, True)
                 If Not ProblemeFTP Then Return ProblemeFTP
                 If CptEssai = NbEssaiMax - 1 Then ProblemeFTP = F_EffaceFichierFTP(NomFichierSurFtp, TypFtp.Login, TypFtp.Pwd, CptEssai + 1, TypFtp.NbEssaiMax, ModeSilencieux)
             Next
@@ -603,7 +607,7 @@ Module M_Ftp
 
         If UriFichier.Scheme <> Uri.UriSchemeFtp Then
             System.Windows.Forms.MessageBox.Show("L'URI du fichier à effacer n'est pas valide", "Une erreur est survenue", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-            Return False
+            Return True
         End If
 
         Try
@@ -630,6 +634,7 @@ Module M_Ftp
             clientFtp.Proxy = Nothing
 
             Dim response As FtpWebResponse = DirectCast(clientFtp.GetResponse, FtpWebResponse)
+            response.Close()
 
             ' Reaching this point means the server accepted the delete; a refusal raises
             ' WebException.
@@ -1183,7 +1188,7 @@ Module M_Ftp
 
         If UriFichier.Scheme <> Uri.UriSchemeFtp Then
             System.Windows.Forms.MessageBox.Show("L'URI du fichier à renommer n'est pas valide", "Une erreur est survenue", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-            Return False
+            Return True
         End If
 
         Try
@@ -1206,6 +1211,7 @@ Module M_Ftp
             clientFtp.Proxy = Nothing
 
             Dim response As FtpWebResponse = DirectCast(clientFtp.GetResponse, FtpWebResponse)
+            response.Close()
 
             ProblemeFTP = False
             Return ProblemeFTP
