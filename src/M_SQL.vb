@@ -733,6 +733,7 @@ Module M_SQL
                 Cptr = Cptr + 1
                 'Redimensionne le tableau de stockage du résultat en augmentant d'1 sa taille de ligne à chaque boucle.
                 ReDim Preserve TabContenu(Cptr)
+                TabContenu(Cptr) = New String(Rs.FieldCount) {}
 
                 For NumColonne = 1 To Rs.FieldCount
                     NomColonne = "Contenu_" & Format(CStr(NumColonne + 1), "0#")
@@ -1222,6 +1223,10 @@ Module M_SQL
             ' If no row matches, the price stays 0, the same value as on error.
             If Rs.Read() Then PrixHT = F_DblNull(Rs("AC_PRIXVEN"))
 
+            Rs.Close()
+            Cmd.Dispose()
+            Cmd = Nothing
+
             'Renvoie le prix HT.
             F_RenvoiePrixCategorieTarifaires = PrixHT
 
@@ -1565,12 +1570,12 @@ Module M_SQL
                 SQL = SQL & "F_ARTICLE.AR_PrixVen AS Prix_Article, F_ARTICLE.AR_SuiviStock, "
                 SQL = SQL & "P_UNITE.U_Intitule, F_ARTCLIENT.AC_Remise AS Tiers_Remise, "
                 ' When no F_ARTCLIENT row matches, AC_PrixVen is NULL. CASE NULL matches no WHEN,
-                ' so the ELSE ISNULL falls back to AR_PrixAch. A stored client price of 0 also
-                ' gives AR_PrixAch. In this branch Tiers_Prix is therefore never NULL while
-                ' F_ARTICLE has the row.
+                ' so the ELSE ISNULL falls back to the sale price AR_PrixVen. A stored client price
+                ' of 0 also gives AR_PrixVen. In this branch Tiers_Prix is therefore never NULL
+                ' while F_ARTICLE has the row.
                 SQL = SQL & "CASE F_ARTCLIENT.AC_PrixVen "
-                SQL = SQL & "WHEN 0 THEN F_ARTICLE.AR_PrixAch "
-                SQL = SQL & "ELSE ISNULL(F_ARTCLIENT.AC_PrixVen, F_ARTICLE.AR_PrixAch) "
+                SQL = SQL & "WHEN 0 THEN F_ARTICLE.AR_PrixVen "
+                SQL = SQL & "ELSE ISNULL(F_ARTCLIENT.AC_PrixVen, F_ARTICLE.AR_PrixVen) "
                 SQL = SQL & "END AS Tiers_Prix "
                 SQL = SQL & "FROM F_ARTICLE LEFT JOIN P_UNITE ON "
                 SQL = SQL & "( F_ARTICLE.AR_UniteVen = P_UNITE.cbMarq ) "
@@ -1672,8 +1677,8 @@ Module M_SQL
                                 PoidsBrutUnitaire = PoidsBrutUnitaire * 1000 * 1000
                                 PoidsNetunitaire = PoidsNetunitaire * 1000 * 1000
                             Case 1
-                                PoidsBrutUnitaire = PoidsBrutUnitaire * 1000 * 500
-                                PoidsNetunitaire = PoidsNetunitaire * 1000 * 500
+                                PoidsBrutUnitaire = PoidsBrutUnitaire * 1000 * 100
+                                PoidsNetunitaire = PoidsNetunitaire * 1000 * 100
                             Case 2
                                 ' Example: AR_UnitePoids 2 with a stored 1.5 gives 1500 in grams.
                                 ' With code 4, a stored 2500 gives 2.5 in grams.
@@ -1690,22 +1695,22 @@ Module M_SQL
                     Case "Kilogramme"
                         Select Case AR_UnitePoids
                             Case 0
-                                PoidsBrutUnitaire = PoidsBrutUnitaire / 1000000
-                                PoidsNetunitaire = PoidsNetunitaire / 1000000
+                                PoidsBrutUnitaire = PoidsBrutUnitaire * 1000
+                                PoidsNetunitaire = PoidsNetunitaire * 1000
                             Case 1
-                                PoidsBrutUnitaire = PoidsBrutUnitaire / 500
-                                PoidsNetunitaire = PoidsNetunitaire / 500
+                                PoidsBrutUnitaire = PoidsBrutUnitaire * 100
+                                PoidsNetunitaire = PoidsNetunitaire * 100
                             Case 2
                                 PoidsBrutUnitaire = PoidsBrutUnitaire
                                 PoidsNetunitaire = PoidsNetunitaire
                             Case 3
-                                ' Example: AR_UnitePoids 3 with a stored 0.25 gives 250 here, and
-                                ' the same article gives 0.25 in the "Gramme" branch.
-                                PoidsBrutUnitaire = PoidsBrutUnitaire * 1000
-                                PoidsNetunitaire = PoidsNetunitaire * 1000
+                                ' Example: AR_UnitePoids 3 with a stored 250 gives 0.25 here, and
+                                ' the same article gives 250 in the "Gramme" branch.
+                                PoidsBrutUnitaire = PoidsBrutUnitaire / 1000
+                                PoidsNetunitaire = PoidsNetunitaire / 1000
                             Case 4
-                                PoidsBrutUnitaire = PoidsBrutUnitaire * 1000 * 1000
-                                PoidsNetunitaire = PoidsNetunitaire * 1000 * 1000
+                                PoidsBrutUnitaire = PoidsBrutUnitaire / 1000 / 1000
+                                PoidsNetunitaire = PoidsNetunitaire / 1000 / 1000
                         End Select
                 End Select
             End If

@@ -227,7 +227,7 @@ Module M_TVA
             OdbcDataReader = OdbcCmd.ExecuteReader
 
             'Traitement de rupture
-            If OdbcDataReader.HasRows Then
+            If OdbcDataReader.Read() Then
 
                 CodeTVAFamille = F_TNull(OdbcDataReader("CodeTVAFamille"))
 
@@ -277,7 +277,7 @@ Module M_TVA
             OdbcDataReader = OdbcCmd.ExecuteReader
 
             'Traitement de rupture
-            If OdbcDataReader.HasRows Then
+            If OdbcDataReader.Read() Then
 
                 CodeTVAArticle = F_TNull(OdbcDataReader("CodeTVAArticle"))
 
@@ -367,7 +367,7 @@ Module M_TVA
             OdbcDataReader = OdbcCmd.ExecuteReader
 
             'Traitement de rupture
-            If OdbcDataReader.HasRows Then
+            If OdbcDataReader.Read() Then
 
                 TauxTVA = F_DblNull(OdbcDataReader("TA_TAUX"))
 
@@ -387,6 +387,8 @@ Module M_TVA
 
         Catch Ex As Exception
 
+            If Not OdbcDataReader Is Nothing Then OdbcDataReader.Close()
+            If Not OdbcCmd Is Nothing Then OdbcCmd.Dispose()
             F_TauxTVA = M04_GestionErreurs.F_InterceptionErreurs(Ex, SynthaxeSQL, "")
 
         End Try
@@ -426,7 +428,7 @@ Module M_TVA
             OdbcDataReader = OdbcCmd.ExecuteReader
 
             'Traitement de rupture
-            If OdbcDataReader.HasRows Then
+            If OdbcDataReader.Read() Then
 
                 TA_Type = F_INull(OdbcDataReader("TA_Type"))
 
@@ -446,6 +448,8 @@ Module M_TVA
 
         Catch Ex As Exception
 
+            If Not OdbcDataReader Is Nothing Then OdbcDataReader.Close()
+            If Not OdbcCmd Is Nothing Then OdbcCmd.Dispose()
             F_RechercheTypeTVA = M04_GestionErreurs.F_InterceptionErreurs(Ex, SynthaxeSQL, "")
 
         End Try
