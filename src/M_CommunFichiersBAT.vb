@@ -40,7 +40,7 @@ Module M_CommunFichiersBAT
             End If
 
             'Planification des traitements ---------------------------------------------
-            If PlanificationDemande = 6 Then    'Affichage de la frame de planification
+            If PlanificationDemande = MsgBoxResult.Yes Then    'Affichage de la frame de planification
                 ResultStr = M_Planifications.F_Planification_BAT()
                 If Not ResultStr = "OK" Then
                     Exit Sub
@@ -59,7 +59,7 @@ Module M_CommunFichiersBAT
     End Sub
 
     ''' <summary>
-    ''' The answer is stored in PlanificationDemande, where the scheduling steps test it against 6.
+    ''' The answer is stored in PlanificationDemande, where the scheduling steps test it against Yes.
     ''' DefaultButton2 makes No the default, so pressing Enter does not schedule anything. The
     ''' function returns "OK" whatever the answer is.
     ''' </summary>
@@ -116,7 +116,6 @@ Module M_CommunFichiersBAT
             End If
 
             Dim FichierInfoApp As FileInfo = My.Computer.FileSystem.GetFileInfo(NomFichierExeComplet)
-            Dim NomFichierExe As String = Left(FichierInfoApp.Name, Len(FichierInfoApp.Name) - 4)
             ' This drops the last four characters, meaning the extension. For example,
             ' "C:\Outils\SauveBaseSQL.exe" becomes "C:\Outils\SauveBaseSQL". The result is passed
             ' on as NomFichierExeComplet, so the linked BAT contents receive the path without its
@@ -258,7 +257,6 @@ Module M_CommunFichiersBAT
         Dim NomFichierBat As String
         Dim NomFichierEtExt As String
         Dim TexteBat As String = ""
-        Dim EmplacementSauvegarde As String = TypSpecifIni.EmplacementSauvegarde
         Dim NomDossierCourt As String
         Dim StrFichierRacine As String
         Try
@@ -274,7 +272,7 @@ Module M_CommunFichiersBAT
             ' The task is recorded only when the user answered Yes. It is recorded before the file
             ' content is built, using the root name without ".bat" and the full BAT path. A
             ' non-"OK" result stops the function before the file is written.
-            If PlanificationDemande = 6 Then ResultStr = M_Planifications.F_MemoTraitementPlanif(StrFichierRacine, NomFichierBat, Periode, TypeSauvegarde, SuffixeNomFichier, "")
+            If PlanificationDemande = MsgBoxResult.Yes Then ResultStr = M_Planifications.F_MemoTraitementPlanif(StrFichierRacine, NomFichierBat, Periode, TypeSauvegarde, SuffixeNomFichier, "")
             If Not ResultStr = "OK" Then
                 Return ResultStr
             End If
@@ -313,9 +311,8 @@ Module M_CommunFichiersBAT
         Dim NomFichierBat As String
         Dim NomFichierEtExt As String
         Dim TexteBat As String = ""
-        Dim EmplacementSauvegarde As String = TypSpecifIni.EmplacementSauvegarde
         Dim NomDossierCourt As String
-        Dim DirBackup As String = ConnexSQL.DataSource
+        Dim NomMoteurSQL As String = ConnexSQL.DataSource
         Dim TailleListe As Integer
         Dim Compteur As Integer
         Try
@@ -332,7 +329,7 @@ Module M_CommunFichiersBAT
                 NomFichierBat = NomDossierComplet + "\" + NomFichierEtExt
                 'Détermine le texte du fichier BAT en fonction du Traitement demandé en Indépendant ou en Lié
                 If TraitementEnCours = "BAT_Independant" Then
-                    ResultStr = M_Fichiers_BAT_Independant.F_ContenuFichierSauveSQLManuelleIndependant(TabListeBase(Compteur), NomDossierCourt, DirBackup, TexteBat)
+                    ResultStr = M_Fichiers_BAT_Independant.F_ContenuFichierSauveSQLManuelleIndependant(TabListeBase(Compteur), NomDossierCourt, NomMoteurSQL, TexteBat)
                 Else
                     ResultStr = M_Fichiers_BAT_Independant.F_ContenuFichierSauveSQLManuelleLie(TabListeBase(Compteur), NomFichierExeComplet, TexteBat)
                 End If
@@ -397,8 +394,7 @@ Module M_CommunFichiersBAT
         Dim NomFichierBat As String
         Dim NomFichierEtExt As String
         Dim TexteBat As String = ""
-        Dim EmplacementSauvegarde As String = TypSpecifIni.EmplacementSauvegarde
-        Dim DirBackup As String = ConnexSQL.DataSource
+        Dim NomMoteurSQL As String = ConnexSQL.DataSource
         Dim StrFichierRacine As String
         Try
             '---------------------------------------------------------------------------------------------
@@ -407,13 +403,13 @@ Module M_CommunFichiersBAT
             StrFichierRacine = "SauveSQL_Master_" + SuffixeNomFichier
             NomFichierEtExt = StrFichierRacine + ".bat"
             NomFichierBat = NomDossierComplet + "\" + NomFichierEtExt
-            If PlanificationDemande = 6 Then ResultStr = M_Planifications.F_MemoTraitementPlanif(StrFichierRacine, NomFichierBat, "Matin", "", SuffixeNomFichier, "")
+            If PlanificationDemande = MsgBoxResult.Yes Then ResultStr = M_Planifications.F_MemoTraitementPlanif(StrFichierRacine, NomFichierBat, "Matin", "", SuffixeNomFichier, "")
             If Not ResultStr = "OK" Then
                 Return ResultStr
             End If
             'Détermine le texte du fichier BAT en fonction du Traitement demandé en Indépendant ou en Lié
             If M02_Declarations.TraitementEnCours = "BAT_Independant" Then
-                ResultStr = M_Fichiers_BAT_Independant.F_ContenuFichierSauveSQLMasterIndependant(NomDossierCourt, DirBackup, SuffixeNomFichier, TexteBat)
+                ResultStr = M_Fichiers_BAT_Independant.F_ContenuFichierSauveSQLMasterIndependant(NomDossierCourt, NomMoteurSQL, SuffixeNomFichier, TexteBat)
             Else
                 ResultStr = M_Fichiers_BAT_Independant.F_ContenuFichierSauveSQLMasterLie(NomFichierExeComplet, SuffixeNomFichier, TexteBat)
             End If
@@ -499,12 +495,12 @@ Module M_CommunFichiersBAT
         '---------------------------------------------------------------------
         Dim ResultStr As String = "OK"
         Dim BaseCochee As Object
-        Dim TailleTabListeBaseFichierExclusion As Integer
+        Dim TailleTabListeBase As Integer
         Dim Compteur As Integer = -1
-        TailleTabListeBaseFichierExclusion = FrmChoixBasesPlanif.ChkListeBase.CheckedItems.Count - 1
+        TailleTabListeBase = FrmChoixBasesPlanif.ChkListeBase.CheckedItems.Count - 1
         ' ReDim without Preserve discards the previous selection before the loop refills the
         ' array.
-        ReDim TabListeBase(TailleTabListeBaseFichierExclusion)
+        ReDim TabListeBase(TailleTabListeBase)
         Try
             For Each BaseCochee In FrmChoixBasesPlanif.ChkListeBase.CheckedItems
                 Compteur += 1

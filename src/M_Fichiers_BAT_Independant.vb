@@ -22,7 +22,7 @@ Module M_Fichiers_BAT_Independant
 
         Dim Res As String = "OK"
         Dim NomMoteurSQL As String = ""
-        Dim Nombase As String
+        Dim NumeroBase As String
         Dim ii As Integer
 
         Cont = ""
@@ -39,8 +39,8 @@ Module M_Fichiers_BAT_Independant
             For i = 0 To UBound(TabListeBase)
                 ' Index 0 becomes "01", giving NOM_BASE01. The second loop must use the same
                 ' format to refer to these variables.
-                Nombase = Format(i + 1, "00")
-                Cont = Cont & "SET NOM_BASE" & Nombase & "=" & TabListeBase(i) & vbCrLf
+                NumeroBase = Format(i + 1, "00")
+                Cont = Cont & "SET NOM_BASE" & NumeroBase & "=" & TabListeBase(i) & vbCrLf
             Next
             Cont = Cont & vbCrLf
 
@@ -50,13 +50,13 @@ Module M_Fichiers_BAT_Independant
                 Cont = Cont & vbCrLf
 
                 'Definition du fichier
-                Nombase = Format(ii + 1, "00")
+                NumeroBase = Format(ii + 1, "00")
                 ' Example: with suffix Paire, base COMPTA and folder D:\Sauve, FICHIER is
                 ' D:\Sauve\COMPTA_Paire.bak. Both backups below write to it.
-                Cont = Cont & "SET FICHIER=%DOSSIER_SAUVEGARDE%\%NOM_BASE" & Nombase & "%_%TRAITEMENT%.bak" & vbCrLf
+                Cont = Cont & "SET FICHIER=%DOSSIER_SAUVEGARDE%\%NOM_BASE" & NumeroBase & "%_%TRAITEMENT%.bak" & vbCrLf
                 Cont = Cont & vbCrLf
 
-                Cont = Cont & "sqlcmd -S %SERVEUR_SQL% -Q """ & "BACKUP DATABASE %NOM_BASE" & Nombase & "% "
+                Cont = Cont & "sqlcmd -S %SERVEUR_SQL% -Q """ & "BACKUP DATABASE %NOM_BASE" & NumeroBase & "% "
                 Cont = Cont & "TO DISK = N'%FICHIER%' "
                 ' Only the "Matin" run overwrites the file with INIT. Every other period appends,
                 ' so the file collects the day's sets from the morning onward.
@@ -74,7 +74,7 @@ Module M_Fichiers_BAT_Independant
                 Cont = Cont & "SKIP, NOREWIND, NOUNLOAD, STATS = 10"" " & vbCrLf
 
                 'Etape Log
-                Cont = Cont & "sqlcmd -S %SERVEUR_SQL% -Q """ & "BACKUP LOG %NOM_BASE" & Nombase & "% "
+                Cont = Cont & "sqlcmd -S %SERVEUR_SQL% -Q """ & "BACKUP LOG %NOM_BASE" & NumeroBase & "% "
                 ' Always NOINIT, so the log set is appended after the data set just written
                 ' instead of replacing it.
                 Cont = Cont & "TO DISK = N'%FICHIER%' WITH NOINIT, "

@@ -24,7 +24,7 @@ Module M_Fichiers_BAT_ParBase
             End If
 
             'Planification
-            If PlanificationDemande = 6 Then
+            If PlanificationDemande = MsgBoxResult.Yes Then
                 Res = F_Planification_BAT()
                 If Res <> "OK" Then
                     Exit Sub
@@ -74,8 +74,8 @@ Module M_Fichiers_BAT_ParBase
     End Function
 
     Private Function F_GenerationFichiersBAT_ParBase(ByVal NomDossierComplet As String, ByVal NomFichierExeSeul As String, ByVal NomFichierExeComplet As String) As String
-        Dim Re As Boolean
-        Dim NomBaseMaster As String
+        Dim BaseExiste As Boolean
+        Dim NomBaseDS As String
         Dim Res As String = "OK"
         Dim NomBase As String
 
@@ -92,13 +92,13 @@ Module M_Fichiers_BAT_ParBase
             End If
 
             'Base DS
-            NomBaseMaster = NomBase & "_DS"
-            Res = F_TestExistenceBaseSQL(NomBaseMaster, Re)
+            NomBaseDS = NomBase & "_DS"
+            Res = F_TestExistenceBaseSQL(NomBaseDS, BaseExiste)
             If Res <> "OK" Then
                 Return Res
             End If
-            If Re Then
-                Res = F_GenerationBATParBase_Base(NomBaseMaster, NomDossierComplet, NomFichierExeSeul, NomFichierExeComplet)
+            If BaseExiste Then
+                Res = F_GenerationBATParBase_Base(NomBaseDS, NomDossierComplet, NomFichierExeSeul, NomFichierExeComplet)
                 If Res <> "OK" Then
                     Return Res
                 End If
@@ -210,7 +210,7 @@ Module M_Fichiers_BAT_ParBase
 
             ' The suffix is passed only when planning is requested. Otherwise the call has two
             ' fields, and the program derives INIT or NOINIT from COMP or DIF.
-            If SuffixeNomFichier <> "" And PlanificationDemande = 6 Then
+            If SuffixeNomFichier <> "" And PlanificationDemande = MsgBoxResult.Yes Then
                 Cont = Cont & " ; " & SuffixeNomFichier
 
                 Res = F_PreparationMemoTraitementPlanif_BAT_Lie(NomFichierExeComplet & ".exe", NomFichierExeSeul, NomBase, _
