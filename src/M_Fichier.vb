@@ -71,17 +71,17 @@ Module M_Fichier
 
     Public Function F_RechercheListeFichier(ByVal DossierSource As String, ByVal ExtensionFichier As String, ByRef TabFichier() As String) As String
         Dim Msg As String
-        Dim MonDossierSource1 As ReadOnlyCollection(Of String)
+        Dim ListeFichiers As ReadOnlyCollection(Of String)
         Dim indice As Integer
 
         Msg = "OK"
         indice = -1
         Try
-            MonDossierSource1 = My.Computer.FileSystem.GetFiles(DossierSource, FileIO.SearchOption.SearchTopLevelOnly, "*." & ExtensionFichier)
+            ListeFichiers = My.Computer.FileSystem.GetFiles(DossierSource, FileIO.SearchOption.SearchTopLevelOnly, "*." & ExtensionFichier)
             ' With no match this gives an empty array with upper bound -1, which the loop in
             ' F_DeplacementListeFichier then skips. Each entry is the name without its folder.
-            ReDim TabFichier(MonDossierSource1.Count - 1)
-            For Each NomCompletFichier As String In MonDossierSource1
+            ReDim TabFichier(ListeFichiers.Count - 1)
+            For Each NomCompletFichier As String In ListeFichiers
                 indice = indice + 1
                 TabFichier(indice) = F_DecrypteNomFichierSeul(NomCompletFichier)
             Next
@@ -315,7 +315,7 @@ Module M_Fichier
     Public Function F_OuvertureGestionnaireConfigurationODBC() As String
         Dim NomCompletFichier32, NomCompletFichierNon32 As String
         Dim Msg As String
-        Dim Pas86, Pas64 As Boolean
+        Dim ExisteNon32, Existe32 As Boolean
         Dim WinDirectory As String
         Dim ExeODBC As String
 
@@ -331,12 +331,12 @@ Module M_Fichier
             ' SysWOW64 exists only on 64-bit Windows and holds the 32-bit odbcad32.exe, which
             ' lists 32-bit data sources. It is tried first, with System32 as the fallback. If
             ' neither file exists nothing starts and "OK" is still returned.
-            Pas64 = My.Computer.FileSystem.FileExists(NomCompletFichier32)
-            If Pas64 = True Then
+            Existe32 = My.Computer.FileSystem.FileExists(NomCompletFichier32)
+            If Existe32 = True Then
                 Process.Start(NomCompletFichier32)
             Else
-                Pas86 = My.Computer.FileSystem.FileExists(NomCompletFichierNon32)
-                If Pas86 = True Then
+                ExisteNon32 = My.Computer.FileSystem.FileExists(NomCompletFichierNon32)
+                If ExisteNon32 = True Then
                     Process.Start(NomCompletFichierNon32)
                 End If
             End If
@@ -385,14 +385,14 @@ Module M_Fichier
             FichTemplate.BaseStream.Seek(0, SeekOrigin.Begin)
             Dim indice As Long
             Dim Lecture As String
-            Dim monsite As Byte
+            Dim Octet As Byte
 
             Lecture = ""
             For indice = 0 To Taille - 1
-                monsite = FichTemplate.ReadByte()
+                Octet = FichTemplate.ReadByte()
                 ' ChrW of each byte gives one character with the same code (0 to 255), so no text
                 ' decoding is done: byte 0x41 becomes "A" and 0xE9 becomes "é".
-                Lecture = Lecture & ChrW(monsite)
+                Lecture = Lecture & ChrW(Octet)
             Next
 
             FichTemplate.Close()
@@ -903,26 +903,26 @@ Module M_Fichier
         If Ok = False Then
             MsgBox("Pas de fichier Log pour l'instant...", MsgBoxStyle.OkOnly)
         Else
-            Dim OK32, NumapiOK86 As Boolean
+            Dim ExisteNon32, Existe32 As Boolean
 
-            Dim NomCompletFichier32, NomCompletFichierNon86, NomMemoNomCompletFichier As String
+            Dim NomCompletFichier32, NomCompletFichierNon32, CommandeNotepad As String
             Dim WinDirectory As String
 
             WinDirectory = Path.GetDirectoryName(Environment.SystemDirectory)
-            NomCompletFichierNon86 = WinDirectory & "\System32\Notepad.exe"
+            NomCompletFichierNon32 = WinDirectory & "\System32\Notepad.exe"
             NomCompletFichier32 = WinDirectory & "\SysWOW64\Notepad.exe"
 
             ' The same order as for the ODBC manager: the SysWOW64 Notepad first, then System32.
             ' With neither present nothing opens.
-            NumapiOK86 = My.Computer.FileSystem.FileExists(NomCompletFichier32)
-            If NumapiOK86 = True Then
-                NomMemoNomCompletFichier = NomCompletFichier32 & " " & CheminCompletNomFichier
-                Shell(NomMemoNomCompletFichier, AppWinStyle.NormalFocus)
+            Existe32 = My.Computer.FileSystem.FileExists(NomCompletFichier32)
+            If Existe32 = True Then
+                CommandeNotepad = NomCompletFichier32 & " " & CheminCompletNomFichier
+                Shell(CommandeNotepad, AppWinStyle.NormalFocus)
             Else
-                OK32 = My.Computer.FileSystem.FileExists(NomCompletFichierNon86)
-                If OK32 = True Then
-                    NomMemoNomCompletFichier = NomCompletFichierNon86 & " " & CheminCompletNomFichier
-                    Shell(NomMemoNomCompletFichier, AppWinStyle.NormalFocus)
+                ExisteNon32 = My.Computer.FileSystem.FileExists(NomCompletFichierNon32)
+                If ExisteNon32 = True Then
+                    CommandeNotepad = NomCompletFichierNon32 & " " & CheminCompletNomFichier
+                    Shell(CommandeNotepad, AppWinStyle.NormalFocus)
                 End If
             End If
 
