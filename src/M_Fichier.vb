@@ -771,7 +771,7 @@ Module M_Fichier
     '* Sorties :    Aucune
     '*****************************************************************************
     '
-    Public Sub F_EcritureFichierBinaire(ByVal asDestComplet As String, ByVal asFichDest As String)
+    Public Sub S_EcritureFichierBinaire(ByVal asContenu As String, ByVal asFichDest As String)
         Dim lStreamWriter As IO.BinaryWriter
         Dim lFileStream As FileStream
         lFileStream = New FileStream(asFichDest, FileMode.OpenOrCreate, FileAccess.ReadWrite)
@@ -780,14 +780,14 @@ Module M_Fichier
         ' therefore not plain text, and F_LectureFichierBinaire would return that prefix as
         ' leading characters. As in every writer here, the content comes first and the path
         ' second.
-        lStreamWriter.Write(asDestComplet)
+        lStreamWriter.Write(asContenu)
         lStreamWriter.Flush()
         lStreamWriter.Close()
         lFileStream.Close()
     End Sub
     '
     '*****************************************************************************
-    Public Function F_EcritureVBFichier(ByVal asDestComplet As String, ByVal asFichDest As String) As String
+    Public Function F_EcritureVBFichier(ByVal asContenu As String, ByVal asFichDest As String) As String
         Dim Msg As String
 
         Msg = "OK"
@@ -795,7 +795,7 @@ Module M_Fichier
         Try
 
             ' True appends, so repeated calls build the file piece by piece.
-            My.Computer.FileSystem.WriteAllText(asFichDest, asDestComplet, True)
+            My.Computer.FileSystem.WriteAllText(asFichDest, asContenu, True)
 
             F_EcritureVBFichier = Msg
 
@@ -806,7 +806,7 @@ Module M_Fichier
         End Try
     End Function
 
-    Public Function F_EcritureFichier(ByVal asDestComplet As String, ByVal asFichDest As String) As String
+    Public Function F_EcritureFichier(ByVal asContenu As String, ByVal asFichDest As String) As String
         Dim Msg As String
         Dim lStreamWriter As IO.StreamWriter
         Dim lFileStream As FileStream
@@ -821,7 +821,7 @@ Module M_Fichier
 
         Try
 
-            lStreamWriter.Write(asDestComplet)
+            lStreamWriter.Write(asContenu)
             lStreamWriter.Flush()
             lStreamWriter.Close()
             lFileStream.Close()
@@ -838,7 +838,7 @@ Module M_Fichier
 
     '
     '*****************************************************************************
-    Public Sub S_EcritureFichierUTF7(ByVal asDestComplet As String, ByVal asFichDest As String)
+    Public Sub S_EcritureFichierUTF7(ByVal asContenu As String, ByVal asFichDest As String)
         Dim lStreamWriter As IO.StreamWriter
         Dim lFileStream As FileStream
         ' Like the other S_Ecriture writers, OpenOrCreate keeps the old length of an existing
@@ -846,46 +846,46 @@ Module M_Fichier
         ' writing in place is wanted.
         lFileStream = New FileStream(asFichDest, FileMode.OpenOrCreate, FileAccess.ReadWrite)
         lStreamWriter = New StreamWriter(lFileStream, System.Text.Encoding.UTF7)
-        lStreamWriter.Write(asDestComplet)
+        lStreamWriter.Write(asContenu)
         lStreamWriter.Flush()
         lStreamWriter.Close()
         lFileStream.Close()
     End Sub
 
-    Public Sub S_EcritureFichierUTF8(ByVal asDestComplet As String, ByVal asFichDest As String)
+    Public Sub S_EcritureFichierUTF8(ByVal asContenu As String, ByVal asFichDest As String)
         Dim lStreamWriter As IO.StreamWriter
         Dim lFileStream As FileStream
         lFileStream = New FileStream(asFichDest, FileMode.OpenOrCreate, FileAccess.ReadWrite)
         ' Encoding.UTF8 writes a byte order mark first. The writer in F_EcritureFichier, given no
         ' encoding, writes UTF-8 without one.
         lStreamWriter = New StreamWriter(lFileStream, System.Text.Encoding.UTF8)
-        lStreamWriter.Write(asDestComplet)
+        lStreamWriter.Write(asContenu)
         lStreamWriter.Flush()
         lStreamWriter.Close()
         lFileStream.Close()
     End Sub
 
-    Public Sub S_EcritureFichierAnsiDefaut(ByVal asDestComplet As String, ByVal asFichDest As String)
+    Public Sub S_EcritureFichierAnsiDefaut(ByVal asContenu As String, ByVal asFichDest As String)
         Dim lStreamWriter As IO.StreamWriter
         Dim lFileStream As FileStream
         lFileStream = New FileStream(asFichDest, FileMode.OpenOrCreate, FileAccess.ReadWrite)
         ' Encoding.Default is the system ANSI code page, so characters outside it are not kept.
         lStreamWriter = New StreamWriter(lFileStream, System.Text.Encoding.Default)
-        lStreamWriter.Write(asDestComplet)
+        lStreamWriter.Write(asContenu)
         lStreamWriter.Flush()
         lStreamWriter.Close()
         lFileStream.Close()
     End Sub
 
 
-    Public Sub S_EcritureFichierUnicode(ByVal asDestComplet As String, ByVal asFichDest As String)
+    Public Sub S_EcritureFichierUnicode(ByVal asContenu As String, ByVal asFichDest As String)
         Dim lStreamWriter As IO.StreamWriter
         Dim lFileStream As FileStream
         lFileStream = New FileStream(asFichDest, FileMode.OpenOrCreate, FileAccess.ReadWrite)
         ' Encoding.Unicode is UTF-16 little-endian and also starts the file with a byte order
         ' mark.
         lStreamWriter = New StreamWriter(lFileStream, System.Text.Encoding.Unicode)
-        lStreamWriter.Write(asDestComplet)
+        lStreamWriter.Write(asContenu)
         lStreamWriter.Flush()
         lStreamWriter.Close()
         lFileStream.Close()
