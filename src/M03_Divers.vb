@@ -423,8 +423,6 @@ Module M03_Divers
 
     Public Function F_LectureArguments() As String()
 
-        Dim X() As String = Nothing
-
         Try
 
             Dim Args As String
@@ -443,7 +441,7 @@ Module M03_Divers
 
             Call F_InterceptionErreurs(Ex, "", "")
 
-            Return X
+            Return Nothing
 
         End Try
 

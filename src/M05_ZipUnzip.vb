@@ -10,7 +10,7 @@ Module M05_ZipUnzip
                                   ) As String
         Try
             'Déclaration de la fonction & des Variables
-            Dim VsEt As String = "OK"
+            Dim VsRes As String = "OK"
 
             Using MyZip As New ZipFile
                 ' The empty path stores the file at the root of the archive, without its source
@@ -19,7 +19,7 @@ Module M05_ZipUnzip
                 MyZip.Save(FichierCompresser)
             End Using
 
-            F_CompressionFichier = VsEt
+            F_CompressionFichier = VsRes
 
         Catch ex As Exception
             ' Callers test for "OK"; any other text comes from F_InterceptionErreurs.
@@ -36,7 +36,7 @@ Module M05_ZipUnzip
                                    ) As String
         Try
             'Déclaration de la fonction & des Variables
-            Dim VsEt As String = "OK"
+            Dim VsRes As String = "OK"
 
             Using zip As ZipFile = ZipFile.Read(FichierCompresser)
                 For Each e As ZipEntry In zip
@@ -49,7 +49,7 @@ Module M05_ZipUnzip
                 Next
             End Using
 
-            F_DecompressionFichier = VsEt
+            F_DecompressionFichier = VsRes
 
         Catch ex As Exception
             F_DecompressionFichier = F_InterceptionErreurs(ex, "", "")

@@ -812,7 +812,6 @@ Module M07_TraiteChaine
         FF_chaine = Replace(FF_chaine, "Ő", "O")
         FF_chaine = Replace(FF_chaine, "Œ", "O")
         FF_chaine = Replace(FF_chaine, "Ŕ", "R")
-        FF_chaine = Replace(FF_chaine, "Ŕ", "R")
         FF_chaine = Replace(FF_chaine, "Ŗ", "R")
         FF_chaine = Replace(FF_chaine, "Ř", "R")
         FF_chaine = Replace(FF_chaine, "Ś", "S")

@@ -39,13 +39,13 @@ Friend Module M_API
         ' Procédure     : F_CheminCourt
         ' Objet         : Transforme le chemin d'un fichier long en chemin dos 8.3
         '---------------------------------------------------------------------
-        Dim TleChemin As New System.Text.StringBuilder(1024)
+        Dim CheminCourt As New System.Text.StringBuilder(1024)
         Try
-            ' The buffer capacity and the size passed are both 1024 characters. Zero is returned
+            ' The size passed is the buffer's capacity, 1024 characters. Zero is returned
             ' when the path cannot be resolved, for example when it does not exist.
-            Dim Result As Integer = Interop.GetShortPathName(Path, TleChemin, 1024)
+            Dim Result As Integer = Interop.GetShortPathName(Path, CheminCourt, CheminCourt.Capacity)
             If Not Result = 0 Then
-                Return TleChemin.ToString
+                Return CheminCourt.ToString
             Else
                 Return Path
             End If
